@@ -1,0 +1,5 @@
+Namespace SentAuditoria
+    ' Auditoria del programa: CierreCaja la crea y no llama a ninguno de sus miembros.
+    Public Class Auditoria
+    End Class
+End Namespace
