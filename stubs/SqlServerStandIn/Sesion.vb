@@ -66,8 +66,8 @@ Class Sesion
             Dim n = Math.Min(tamanoPaquete - 8, datos.Length - pos)
             Dim fin = pos + n = datos.Length
             Dim largo = n + 8
-            flujo.Write({4, If(fin, 1, 0), CByte(largo >> 8), CByte(largo And &HFF), 0, 51, id, 0}, 0, 8)
-            flujo.Write(datos, pos, n)
+            Dim paquete = New Byte() {4, If(fin, 1, 0), CByte(largo >> 8), CByte(largo And &HFF), 0, 51, id, 0}.Concat(datos.Skip(pos).Take(n)).ToArray()
+            flujo.Write(paquete, 0, paquete.Length)
             pos += n
             id = CByte((id + 1) Mod 256)
             If fin Then Exit Do
