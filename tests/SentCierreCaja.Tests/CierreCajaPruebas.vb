@@ -67,8 +67,8 @@ Public Class CierreCajaPruebas
         Insertar("CAJAEGRESOS", cod, 1, 1, 1, tipoEgreso, forma, If(proceso = Nothing, Dia, proceso), Dia, Dia, "EGRESO", importe, cotizacion)
     End Sub
 
-    Private Shared Sub Deposito(efectivo As Decimal)
-        Insertar("CREDITOS", "100", 1, 1, 1, 55, Dia, Dia, Dia, efectivo, 0D, 1D)
+    Private Shared Sub Deposito(efectivo As Decimal, Optional cheques As Decimal = 0D)
+        Insertar("CREDITOS", "100", 1, 1, 1, 55, Dia, Dia, Dia, efectivo, cheques, 1D)
     End Sub
 
     Private Shared Sub Cierre(Optional usuarioEnvio As Object = Nothing)
@@ -163,9 +163,9 @@ Public Class CierreCajaPruebas
     <InlineData(11)>
     Public Sub CierreEnCero_cuenta_cada_movimiento_en_su_lado(movimiento As Integer)
         Select Case movimiento
-            Case 1 ' venta contado (1) depositada (13)
+            Case 1 ' venta contado (1) depositada en efectivo y cheques (13)
                 Venta(1, 1000D)
-                Deposito(1000D)
+                Deposito(600D, 400D)
             Case 2 ' cobranza de credito depositada
                 Ingreso(1, 1, EFE, 1000D)
                 Insertar("CAJAFACTURASCREDITO", 1, 1, 1, EFE)
