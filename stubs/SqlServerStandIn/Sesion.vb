@@ -31,7 +31,8 @@ Class Sesion
                     End Select
                 Loop
             End Using
-        Catch ex As IOException
+        Catch ex As Exception
+            Console.Error.WriteLine(ex.Message)
         Finally
             cliente.Close()
         End Try
@@ -180,12 +181,11 @@ Class Sesion
                 End Select
                 If b.Length > 0 Then
                     Select Case tipo
-                        Case &H26 : p.Value = If(b.Length = 8, BitConverter.ToInt64(b, 0), CLng(BitConverter.ToInt32(b, 0)))
+                        Case &H26 : p.Value = If(b.Length = 8, CObj(BitConverter.ToInt64(b, 0)), BitConverter.ToInt32(b, 0))
                         Case &H68 : p.Value = b(0) <> 0
-                        Case &H6D : p.Value = If(b.Length = 8, BitConverter.ToDouble(b, 0), BitConverter.ToSingle(b, 0))
+                        Case &H6D : p.Value = If(b.Length = 8, BitConverter.ToDouble(b, 0), CDbl(BitConverter.ToSingle(b, 0)))
                         Case Else : p.Value = New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b, 0)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(b, 4) * 10 / 3.0))
                     End Select
-                    If p.NpgsqlDbType = NpgsqlDbType.Integer Then p.Value = CInt(p.Value)
                 End If
             Case &H6A, &H6C
                 r.ReadByte() : r.ReadByte()
