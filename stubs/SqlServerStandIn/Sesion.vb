@@ -260,26 +260,32 @@ Class Sesion
             dr.GetValues(fila)
             filas.Add(fila)
         Loop
-        Dim tipos(dr.FieldCount - 1) As Type, escalas(dr.FieldCount - 1) As Integer
+        ' Each column's TDS type: INTN, DECIMALN, FLTN, DATETIMN, BITN, else NVARCHAR.
+        Dim tipos(dr.FieldCount - 1) As Byte, escalas(dr.FieldCount - 1) As Integer
         w.Write(CByte(&H81)) : w.Write(CUShort(dr.FieldCount))
         For i = 0 To dr.FieldCount - 1
-            tipos(i) = dr.GetFieldType(i)
             w.Write(0) : w.Write(CUShort(1))
-            Select Case tipos(i)
+            Select Case dr.GetFieldType(i)
                 Case GetType(Integer), GetType(Short), GetType(Byte), GetType(Long)
-                    w.Write(CByte(&H26)) : w.Write(CByte(If(tipos(i) Is GetType(Long), 8, 4)))
+                    tipos(i) = &H26
+                    w.Write(New Byte() {&H26, If(dr.GetFieldType(i) Is GetType(Long), 8, 4)})
                 Case GetType(Decimal)
+                    tipos(i) = &H6A
                     For Each f In filas
                         If Not IsDBNull(f(i)) Then escalas(i) = Math.Max(escalas(i), (Decimal.GetBits(f(i))(3) >> 16) And &HFF)
                     Next
                     w.Write(New Byte() {&H6A, 17, 38, CByte(escalas(i))})
                 Case GetType(Double), GetType(Single)
+                    tipos(i) = &H6D
                     w.Write(New Byte() {&H6D, 8})
                 Case GetType(DateTime), GetType(DateOnly)
+                    tipos(i) = &H6F
                     w.Write(New Byte() {&H6F, 8})
                 Case GetType(Boolean)
+                    tipos(i) = &H68
                     w.Write(New Byte() {&H68, 1})
                 Case Else
+                    tipos(i) = &HE7
                     w.Write(CByte(&HE7)) : w.Write(CUShort(8000)) : w.Write(New Byte() {9, 4, &HD0, 0, &H34})
             End Select
             Dim nombre = dr.GetName(i)
@@ -294,30 +300,30 @@ Class Sesion
         Done(w, fin, &H11, &HC1, filas.Count)
     End Sub
 
-    Private Shared Sub Valor(w As BinaryWriter, tipo As Type, escala As Integer, v As Object)
+    Private Shared Sub Valor(w As BinaryWriter, tipo As Byte, escala As Integer, v As Object)
         If IsDBNull(v) Then
-            If tipo Is GetType(String) OrElse Not {GetType(Integer), GetType(Short), GetType(Byte), GetType(Long), GetType(Decimal), GetType(Double), GetType(Single), GetType(DateTime), GetType(DateOnly), GetType(Boolean)}.Contains(tipo) Then
-                w.Write(UShort.MaxValue)
-            Else
-                w.Write(CByte(0))
-            End If
+            If tipo = &HE7 Then w.Write(UShort.MaxValue) Else w.Write(CByte(0))
             Return
         End If
         Select Case tipo
-            Case GetType(Long) : w.Write(CByte(8)) : w.Write(CLng(v))
-            Case GetType(Integer), GetType(Short), GetType(Byte) : w.Write(CByte(4)) : w.Write(CInt(v))
-            Case GetType(Decimal)
+            Case &H26
+                If TypeOf v Is Long Then
+                    w.Write(CByte(8)) : w.Write(CLng(v))
+                Else
+                    w.Write(CByte(4)) : w.Write(CInt(v))
+                End If
+            Case &H6A
                 Dim d As Decimal = v
                 Dim m = BigInteger.Parse(Math.Abs(d).ToString("F" & escala, Globalization.CultureInfo.InvariantCulture).Replace(".", ""))
                 Dim b(15) As Byte
                 m.ToByteArray().Take(16).ToArray().CopyTo(b, 0)
                 w.Write(CByte(17)) : w.Write(CByte(If(d < 0, 0, 1))) : w.Write(b)
-            Case GetType(Double), GetType(Single) : w.Write(CByte(8)) : w.Write(CDbl(v))
-            Case GetType(DateTime), GetType(DateOnly)
+            Case &H6D : w.Write(CByte(8)) : w.Write(CDbl(v))
+            Case &H6F
                 Dim f As DateTime = If(TypeOf v Is DateOnly, CType(v, DateOnly).ToDateTime(TimeOnly.MinValue), v)
                 w.Write(CByte(8)) : w.Write((f.Date - New DateTime(1900, 1, 1)).Days)
                 w.Write(CUInt(Math.Round(f.TimeOfDay.Ticks * 3 / 100000.0)))
-            Case GetType(Boolean) : w.Write(CByte(1)) : w.Write(CByte(If(CBool(v), 1, 0)))
+            Case &H68 : w.Write(CByte(1)) : w.Write(CByte(If(CBool(v), 1, 0)))
             Case Else
                 Dim s = Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)
                 w.Write(CUShort(s.Length * 2)) : w.Write(Encoding.Unicode.GetBytes(s))
