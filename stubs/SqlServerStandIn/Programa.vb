@@ -21,7 +21,7 @@ Module Programa
             Ejecutar(cnn, TSql.Funciones)
             Ejecutar(cnn, TSql.APostgres(esquema))
         End Using
-        TSql.NombresEsquema = esquema
+        TSql.LeerNombres(esquema)
         Dim oyente As New TcpListener(IPAddress.Loopback, puerto)
         oyente.Start()
         Console.WriteLine("SQL Server stand-in listening on 127.0.0.1:" & puerto)

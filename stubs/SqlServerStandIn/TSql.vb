@@ -14,8 +14,14 @@ CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 CREATE FUNCTION tsql_bit_igual(b boolean, n integer) RETURNS boolean LANGUAGE sql AS $$ SELECT b = (n <> 0) $$;
 CREATE OPERATOR = (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = tsql_bit_igual);"
 
-    ' The schema script: the spelling of its table and column names, which PostgreSQL folds to lower case.
-    Public NombresEsquema As String = ""
+    ' The schema script's spelling of its table and column names, which PostgreSQL folds to lower case; read at start.
+    Public ReadOnly NombresEsquema As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+    Public Sub LeerNombres(esquema As String)
+        For Each m As Match In Regex.Matches(esquema, "\w+")
+            NombresEsquema.TryAdd(m.Value, m.Value)
+        Next
+    End Sub
 
     Private ReadOnly Cast As New Regex("\bCAST\s*\(", RegexOptions.IgnoreCase)
 
@@ -77,8 +83,8 @@ CREATE OPERATOR = (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = tsql_bit_ig
         For Each m As Match In Regex.Matches(sql, "\bAS\s+(\w+)", RegexOptions.IgnoreCase)
             d.TryAdd(m.Groups(1).Value, m.Groups(1).Value)
         Next
-        For Each m As Match In Regex.Matches(NombresEsquema, "\w+")
-            d.TryAdd(m.Value, m.Value)
+        For Each nombre In NombresEsquema
+            d.TryAdd(nombre.Key, nombre.Value)
         Next
         Return d
     End Function
