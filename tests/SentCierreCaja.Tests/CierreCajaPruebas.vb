@@ -32,23 +32,23 @@ Public Class CierreCajaPruebas
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each tabla In Tablas
-            Insertar(Nothing, tabla)
+            Ejecutar("DELETE FROM " & tabla)
         Next
     End Sub
 
-    ' Una fila con sus valores como parametros, en el orden de las columnas de Esquema.sql (sin tabla: borra todas).
-    Private Shared Sub Insertar(tabla As String, ParamArray valores() As Object)
-        Using cnn As New SqlClient.SqlConnection(Configuration.ConfigurationManager.ConnectionStrings("BD").ConnectionString)
-            cnn.Open()
-            Dim sql = If(tabla Is Nothing, "DELETE FROM " & valores(0),
-                         "INSERT INTO " & tabla & " VALUES (" & String.Join(", ", valores.Select(Function(v, i) "@p" & i)) & ")")
-            Using cmd As New SqlClient.SqlCommand(sql, cnn)
-                For i = 0 To valores.Length - 1
-                    If tabla IsNot Nothing Then cmd.Parameters.AddWithValue("@p" & i, If(valores(i), DBNull.Value))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
+    ' Una sentencia con sus valores como parametros @p0, @p1..., por la conexion del programa (BD.ABD).
+    Private Shared Sub Ejecutar(sql As String, ParamArray valores() As Object)
+        Using cnn = New BD.ABD().Abrir(), cmd As New SqlClient.SqlCommand(sql, cnn)
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, If(valores(i), DBNull.Value))
+            Next
+            cmd.ExecuteNonQuery()
         End Using
+    End Sub
+
+    ' Una fila, con sus valores en el orden de las columnas de Esquema.sql.
+    Private Shared Sub Insertar(tabla As String, ParamArray valores() As Object)
+        Ejecutar("INSERT INTO " & tabla & " VALUES (" & String.Join(", ", valores.Select(Function(v, i) "@p" & i)) & ")", valores)
     End Sub
 
     ' Movimientos de la caja 1 de la empresa 1, en guaranies.
@@ -84,7 +84,7 @@ Public Class CierreCajaPruebas
         Venta(1, 1000D)
         Deposito(1000D)
         Assert.True(CierreEnCero())
-        Insertar(Nothing, "CREDITOS")
+        Ejecutar("DELETE FROM CREDITOS")
         Deposito(600D)
         Assert.False(CierreEnCero())
     End Sub
