@@ -615,7 +615,7 @@ Public Class CierreCaja
             MsgBox("Ha ocurrido un error...!!! ")
             verificarCierreEnCero = False
         Finally
-
+            Call ser.Cerrar(cnn)
         End Try
 
     End Function
@@ -657,7 +657,7 @@ Public Class CierreCaja
             cnn = ser.Abrir()
             cmd.Connection = cnn
             cmd.CommandText = Me.sql
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             RecorrerCotizacion = dr
         Catch ex As Exception
             MsgBox(ex.ToString)
@@ -702,7 +702,7 @@ Public Class CierreCaja
             cmd.Connection = cnn
             cmd.CommandText = Me.sql
             cmd.Parameters.AddWithValue("@fechaCierre", If(Fecha_cierre, ""))
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             DsRecorrerFormasCobroCierre = dr
         Catch ex As Exception
             MsgBox(ex.ToString)
@@ -932,7 +932,7 @@ Public Class CierreCaja
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Ha ocurrido un error...!!!")
             Return 0
         Finally
-
+            Call ser.Cerrar(cnn)
         End Try
     End Function
     Public Function verificarCierreEnCeroParaInformeNuevo_ALT06062022(empCodigo As Long, NumeroCaja As String, fecha As String) As Decimal
@@ -1156,7 +1156,7 @@ Public Class CierreCaja
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Ha ocurrido un error...!!!")
             Return 0
         Finally
-
+            Call ser.Cerrar(cnn)
         End Try
     End Function
     Public Function verificarCierreEnCeroParaInforme(ByVal empCodigo As Long, _
@@ -1470,7 +1470,7 @@ Public Class CierreCaja
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Ha ocurrido un error...!!!")
             Return 0
         Finally
-
+            Call ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -2050,7 +2050,7 @@ Public Class CierreCaja
             MsgBox("Ha ocurrido un error...!!! ")
             verificarMovimiento = False
         Finally
-
+            Call ser.Cerrar(cnn)
         End Try
 
     End Function

@@ -75,6 +75,12 @@ Public Class CierreCajaPruebas
         Insertar("CAJACIERRE", 1, 1, 1, Dia, usuarioEnvio, Dia, Nothing, Nothing, Nothing, Nothing)
     End Sub
 
+    ' La conexion que la ultima llamada dejo en CierreCaja (su campo cnn) queda cerrada.
+    Private Shared Sub ConexionCerrada(caja As CierreCaja)
+        Dim cnn As SqlClient.SqlConnection = GetType(CierreCaja).GetField("cnn", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja)
+        Assert.Equal(ConnectionState.Closed, cnn.State)
+    End Sub
+
     Private Shared Function CierreEnCero(Optional decimales As Integer = 0) As Boolean
         Return New CierreCaja().verificarCierreEnCero(1, Ingresos, Egresos, Depositos, decimales)
     End Function
@@ -83,7 +89,9 @@ Public Class CierreCajaPruebas
     Public Sub CierreEnCero_cuando_la_venta_se_deposita_entera()
         Venta(1, 1000D)
         Deposito(1000D)
-        Assert.True(CierreEnCero())
+        Dim caja As New CierreCaja
+        Assert.True(caja.verificarCierreEnCero(1, Ingresos, Egresos, Depositos, 0))
+        ConexionCerrada(caja)
         Ejecutar("DELETE FROM CREDITOS")
         Deposito(600D)
         Assert.False(CierreEnCero())
@@ -100,11 +108,13 @@ Public Class CierreCajaPruebas
     Public Sub RecorrerCotizacion_da_la_ultima_de_cada_moneda()
         Insertar("COTIZACION", 1, Dia.AddDays(-1), 7300D, 7400D)
         Insertar("COTIZACION", 1, Dia, 7350D, 7450D)
-        Using dr = New CierreCaja().RecorrerCotizacion(1)
+        Dim caja As New CierreCaja
+        Using dr = caja.RecorrerCotizacion(1)
             Assert.True(dr.Read())
             Assert.Equal({"GUARANIES", "7350", "7450", "16/12/2026"}, {dr("DESMONEDA"), CInt(dr("FACTORCOBRO")).ToString(), CInt(dr("FACTORVENTA")).ToString(), dr("FECHA")})
             Assert.False(dr.Read())
         End Using
+        ConexionCerrada(caja)
     End Sub
 
     <Fact>
@@ -113,11 +123,13 @@ Public Class CierreCajaPruebas
         Insertar("CAJASALDO", 1, EFE, 1, 1D, 1D, 1000D)
         Insertar("CAJASALDO", 1, CHE, 1, 1D, 1D, 500D)
         Dim filas As New List(Of String)
-        Using dr = New CierreCaja().DsRecorrerFormasCobroCierre(1, 1, "16/12/2026")
+        Dim caja As New CierreCaja
+        Using dr = caja.DsRecorrerFormasCobroCierre(1, 1, "16/12/2026")
             While dr.Read()
                 filas.Add(String.Join(" ", dr("NUMFORCOBRO"), dr("MONEDA"), CInt(dr("IMPORTE")), dr("USU1"), dr("FECHA1"), dr("USU2"), "[" & dr("FECHA2") & "]"))
             End While
         End Using
+        ConexionCerrada(caja)
         filas.Sort()
         Assert.Equal({"CHE GS 500 7 16/12/2026 0 []", "EFE GS 1000 7 16/12/2026 0 []"}, filas)
     End Sub
@@ -126,14 +138,18 @@ Public Class CierreCajaPruebas
     Public Sub CierreEnCeroParaInformeNuevo_da_el_saldo_del_dia()
         Venta(1, 1000D)
         Egreso(1, EFE, 300D)
-        Assert.Equal(700D, New CierreCaja().verificarCierreEnCeroParaInformeNuevo(1, "001", "16/12/2026"))
+        Dim caja As New CierreCaja
+        Assert.Equal(700D, caja.verificarCierreEnCeroParaInformeNuevo(1, "001", "16/12/2026"))
+        ConexionCerrada(caja)
     End Sub
 
     <Fact>
     Public Sub CierreEnCeroParaInformeNuevo_ALT06062022_cuenta_los_egresos_por_fecha_de_movimiento()
         Venta(1, 1000D)
         Egreso(1, CHE, 200D, proceso:=Dia.AddDays(-1))
-        Assert.Equal(800D, New CierreCaja().verificarCierreEnCeroParaInformeNuevo_ALT06062022(1, "001", "16/12/2026"))
+        Dim caja As New CierreCaja
+        Assert.Equal(800D, caja.verificarCierreEnCeroParaInformeNuevo_ALT06062022(1, "001", "16/12/2026"))
+        ConexionCerrada(caja)
         Assert.Equal(1000D, New CierreCaja().verificarCierreEnCeroParaInformeNuevo(1, "001", "16/12/2026"))
     End Sub
 
@@ -142,13 +158,17 @@ Public Class CierreCajaPruebas
         Venta(1, 1000D)
         Egreso(1, EFE, 300D)
         Deposito(200D)
-        Assert.Equal(500D, New CierreCaja().verificarCierreEnCeroParaInforme(1, Ingresos, Egresos, Depositos))
+        Dim caja As New CierreCaja
+        Assert.Equal(500D, caja.verificarCierreEnCeroParaInforme(1, Ingresos, Egresos, Depositos))
+        ConexionCerrada(caja)
     End Sub
 
     <Fact>
     Public Sub Movimiento_solo_en_un_dia_con_movimientos()
         Venta(1, 1000D)
-        Assert.True(New CierreCaja().verificarMovimiento(1, Ingresos, Egresos, Depositos))
+        Dim caja As New CierreCaja
+        Assert.True(caja.verificarMovimiento(1, Ingresos, Egresos, Depositos))
+        ConexionCerrada(caja)
         Assert.False(New CierreCaja().verificarMovimiento(1, Ingresos.Replace("16/12", "17/12"), Egresos.Replace("16/12", "17/12"), Depositos.Replace("16/12", "17/12")))
     End Sub
 
