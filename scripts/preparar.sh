@@ -10,8 +10,9 @@ if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command
 fi
 read -r version cluster port _ _ datadir _ < <(pg_lsclusters -h | head -1)
 if ! pg_isready -q -p "$port"; then
-  # A machine that stopped without shutting PostgreSQL down leaves its pid file, whose number may now be another process's.
-  rm -f "$datadir/postmaster.pid"
+  # A machine that stopped without shutting PostgreSQL down leaves its pid file and its socket's lock file, whose number
+  # may now be another process's.
+  rm -f "$datadir/postmaster.pid" "/var/run/postgresql/.s.PGSQL.$port" "/var/run/postgresql/.s.PGSQL.$port.lock"
   pg_ctlcluster "$version" "$cluster" start
 fi
 runuser -u postgres -- psql -p "$port" -tAc "SELECT 1 FROM pg_roles WHERE rolname = 'sentcierre'" | grep -q 1 ||
