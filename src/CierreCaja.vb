@@ -1433,30 +1433,30 @@ Public Class CierreCaja
             Dim salida As Decimal = 0
             Dim entrada As Decimal = 0
             Dim Saldo As Decimal = 0
-            Dim importEmov As Decimal
+            Dim importeMov As Decimal
             While dr.Read
                 If IsDBNull(dr.Item("IMPORTEINFORME")) Then
-                    importEmov = 0
+                    importeMov = 0
                 Else
-                    importEmov = dr.Item("IMPORTEINFORME")
+                    importeMov = dr.Item("IMPORTEINFORME")
                 End If
                 Select Case dr.Item("MOVIMIENTO")
                     Case 1
-                        salida = salida + importEmov
+                        salida = salida + importeMov
                     Case 2
-                        salida = salida + importEmov
+                        salida = salida + importeMov
                     Case 4
-                        salida = salida + importEmov
+                        salida = salida + importeMov
                     Case 5
-                        entrada = entrada + importEmov
+                        entrada = entrada + importeMov
                     Case 9
-                        entrada = entrada + importEmov
+                        entrada = entrada + importeMov
                     Case 10
-                        entrada = entrada + importEmov
+                        entrada = entrada + importeMov
                     Case 11
-                        entrada = entrada + importEmov
+                        entrada = entrada + importeMov
                     Case 13
-                        entrada = entrada + importEmov
+                        entrada = entrada + importeMov
                 End Select
             End While
             dr.Close()
